@@ -1,5 +1,8 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeFile="NewAppointment.aspx.vb" Inherits="AppointmentBookingPage" %>
+<%@ Page Language="C#" AutoEventWireup="false" CodeBehind="NewAppointment.aspx.vb" Inherits="AppointmentBookingPage" %>
 
+<script src="lib/jquery.min.js" type="text/javascript"></script>
+<script src="lib/jquery-ui.min.js" type="text/javascript"></script>
+<link href="lib/jquery-ui.min.css" rel="stylesheet" type="text/css" />
 <script type="text/javascript" language="javascript" src="../Physiotherapy/js/AppointmentList_Old.js"></script>
 <link href="../Physiotherapy/Css/style.css" rel="stylesheet" type="text/css" />
 <script src="js/NewAppointment.js?ReleaseNo=20454" type="text/javascript"></script>
@@ -65,6 +68,11 @@
                 </ProgressTemplate>
             </asp:UpdateProgress>
             <div id="divMessage" class="divNormalMessage" style="display: none; width:94%;">
+            </div>
+            <div id="divPatientMessage" style="display: none;">
+                <div id="divPMessage"></div>
+                <button type="button" id="btnMsgOK">OK</button>
+                <button type="button" id="btnMsgClose">Close</button>
             </div>
             <asp:UpdatePanel ID="UpdatePanel2" runat="server">
                 <Triggers>
