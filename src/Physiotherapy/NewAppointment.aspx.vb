@@ -372,6 +372,10 @@ Public Class AppointmentBookingPage
 		SaveAppoinment()
 	End Sub
 
+	Protected Sub btnEdit_Click(sender As Object, e As EventArgs) Handles btnEdit.Click
+		ControlLock(False)
+	End Sub
+
 	Protected Sub btnClear_ServerClick(sender As Object, e As EventArgs) Handles btnClear.ServerClick
 		txtSearchDOB.Value = ""
 		txtSearchEmail.Value = ""
@@ -403,6 +407,7 @@ Public Class AppointmentBookingPage
 		cmbSalutation.DataTextField = "SaAlias"
 		cmbSalutation.DataValueField = "SaCode"
 		cmbSalutation.DataBind()
+		cmbSalutation.Items.Insert(0, New ListItem("--Select--", 0))
 		_Criteria.Add("PtNo", "=", hidptno.Value, "")
 		_PatientDto = _PatientBll.Retrieve(_Criteria)(0)
 		Dim sStatus As String = _PatientBll.CheckDeathStatus(_PatientDto.PtNo)
@@ -546,6 +551,7 @@ Public Class AppointmentBookingPage
 			cmbSalutation.DataTextField = "SaAlias"
 			cmbSalutation.DataValueField = "SaCode"
 			cmbSalutation.DataBind()
+			cmbSalutation.Items.Insert(0, New ListItem("--Select--", 0))
 			_Criteria.Add("PtNo", "=", e.CommandArgument, "")
 			_PatientDto = _PatientBll.Retrieve(_Criteria)(0)
 			Dim sStatus As String = _PatientBll.CheckDeathStatus(_PatientDto.PtNo)

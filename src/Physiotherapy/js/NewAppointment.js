@@ -59,4 +59,6 @@ $(function () {
         }
     });
     $(document).on('click', '#btnMsgOK, #btnMsgClose', function () { $('#divPatientMessage').hide(); });
+    // A submit button that posts back from its onclick must not submit the form a second time.
+    $(document).on('click', 'button[type=submit][onclick*="__doPostBack"]', function (e) { e.preventDefault(); });
 });
