@@ -14,7 +14,7 @@ INSERT INTO machine_schedule VALUES ('XB', '09:00', '12:00', '10:00', '10:30', 1
 INSERT INTO slot_block VALUES ('XC', '2030-01-07', '10:00', '10:30', 'N'), ('XD', '2030-01-07', '10:00', '10:30', 'Y');
 
 INSERT INTO patient (ptno, sacode, ptfullname, ptgender, ptdob, ptmobile, ptemail, ptnationality, ptaddress1, ptaddress2, ptcode) VALUES
-    ('XP01', '1', 'Xavier Quill', 'M', '1980-05-10', '7770001', 'xavier@example.com', 'Kenyan', '12 Main St', 'Kochi', 'GEN'),
+    ('XP01', '1', 'Xavier Quill', 'M', (current_date + 1 - interval '48 years')::date, '7770001', 'xavier@example.com', 'Kenyan', '12 Main St', 'Kochi', 'GEN'),
     ('XP02', '1', 'Xander Late', 'M', '1950-01-01', '7770002', '', '', '', '', NULL),
     ('XP03', '3', 'Xena Owing', 'F', '1970-03-03', '7770003', '', '', '', '', NULL),
     ('XP04', '2', 'Xiomara Gel', 'F', '1990-01-20', '7770004', '', '', '', '', NULL);

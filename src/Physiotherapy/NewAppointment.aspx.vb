@@ -238,6 +238,7 @@ Public Class AppointmentBookingPage
 						If DateDiff(DateInterval.Day, PDate, Date.Today) <> 0 Then
 							Dim iYear As Long = DateDiff(DateInterval.Year, PDate, Date.Today)
 							Dim iMonths As Long = DateDiff(DateInterval.Month, PDate.AddYears(iYear), Date.Today)
+							If PDate.AddYears(iYear).AddMonths(iMonths) > Date.Today Then iMonths = iMonths - 1
 							If iMonths < 0 Then
 								iYear = iYear - 1
 								iMonths = 12 + iMonths
@@ -466,6 +467,7 @@ Public Class AppointmentBookingPage
 			If DateDiff(DateInterval.Day, PDate, Date.Today) <> 0 Then
 				Dim iYear As Long = DateDiff(DateInterval.Year, PDate, Date.Today)
 				Dim iMonths As Long = DateDiff(DateInterval.Month, PDate.AddYears(iYear), Date.Today)
+				If PDate.AddYears(iYear).AddMonths(iMonths) > Date.Today Then iMonths = iMonths - 1
 				If iMonths < 0 Then
 					iYear = iYear - 1
 					iMonths = 12 + iMonths
@@ -610,6 +612,7 @@ Public Class AppointmentBookingPage
 				If DateDiff(DateInterval.Day, PDate, Date.Today) <> 0 Then
 					Dim iYear As Long = DateDiff(DateInterval.Year, PDate, Date.Today)
 					Dim iMonths As Long = DateDiff(DateInterval.Month, PDate.AddYears(iYear), Date.Today)
+					If PDate.AddYears(iYear).AddMonths(iMonths) > Date.Today Then iMonths = iMonths - 1
 					If iMonths < 0 Then
 						iYear = iYear - 1
 						iMonths = 12 + iMonths

@@ -43,8 +43,13 @@ Public Class PatientTests
 		oPage.Post("__EVENTTARGET=grdclick", "hidptno=XP01")
 		Assert.Equal("Patient ID: XP01", oPage.Text("lblPatientID"))
 		Assert.Equal("General", oPage.Text("lblPatientType"))
-		Assert.Equal("10/05/1980", oPage.Value("txtDOB"))
-		Assert.Equal(CStr(DateDiff(DateInterval.Year, #5/10/1980#, Date.Today) + If(Date.Today < New Date(Date.Today.Year, 5, 10), -1, 0)), oPage.Value("txtAgeYears"))
+		Dim dDOB As Date = Date.Today.AddDays(1).AddYears(-48)
+		Assert.Equal(dDOB.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture), oPage.Value("txtDOB"))
+		'The age as a person counts it: the birthdays passed, the months since the last one, the days left.
+		Dim iYears As Integer = Enumerable.Range(0, 200).Last(Function(n) dDOB.AddYears(n) <= Date.Today)
+		Dim iMonths As Integer = Enumerable.Range(0, 12).Last(Function(n) dDOB.AddYears(iYears).AddMonths(n) <= Date.Today)
+		Dim iDays As Integer = (Date.Today - dDOB.AddYears(iYears).AddMonths(iMonths)).Days
+		Assert.Equal({iYears, iMonths, iDays}.Select(Function(n) CStr(n)), {oPage.Value("txtAgeYears"), oPage.Value("txtAgeMonths"), oPage.Value("txtAgeDays")})
 		Assert.Contains("12 Main St, Kochi</textarea>", oPage.Html)
 		Assert.Matches("<select name=""cmbSalutation""[^>]*>\s*<option value=""0"">--Select--</option>\s*<option selected=""selected"" value=""1"">", oPage.Html)
 		Assert.Matches("id=""txtFirstName""[^>]*disabled", oPage.Html)
