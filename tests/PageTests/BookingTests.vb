@@ -74,9 +74,12 @@ Public Class BookingTests
 
 	<Fact>
 	Public Sub EditThroughThePhysioRequestLoadsItsBooking()
-		Dim oPage As PageClient = PageClient.Open("Equipment=XE&Ecode=XE&Date=14/01/2030&Time=09:00-15&AE=E&PhyCode=4242&Pdcode=USTH&AppLhCode=H1")
+		Dim sEdit As String = "Equipment=XE&Ecode=XE&Date=14/01/2030&Time=09:00-15&AE=E&AppSerial=900002&AppLhCode=H1&PhyCode=4242&Pdcode=USTH"
+		Dim oPage As PageClient = PageClient.Open(sEdit)
 		Assert.Equal("Patient ID: XP01", oPage.Text("lblPatientID"))
 		Assert.Contains("<option selected=""selected"" value=""09:30"">", oPage.Html)
+		Assert.Contains(Saved, oPage.Post("cmbSlotTimeTo=09:45", "btnSaveAppointment=x"))
+		Assert.Contains("<option selected=""selected"" value=""09:45"">", PageClient.Open(sEdit).Html)
 	End Sub
 
 	<Fact>
