@@ -13,6 +13,7 @@ INSERT INTO machine_schedule SELECT eq_code, '09:00', '12:00', NULL, NULL, 15 FR
 INSERT INTO machine_schedule VALUES ('XB', '09:00', '12:00', '10:00', '10:30', 15);
 INSERT INTO slot_block VALUES ('XC', '2030-01-07', '10:00', '10:30', 'N'), ('XD', '2030-01-07', '10:00', '10:30', 'Y');
 
+-- XP01 was born tomorrow 48 years ago (a leap year stays one), so this month's day of birth is not yet reached.
 INSERT INTO patient (ptno, sacode, ptfullname, ptgender, ptdob, ptmobile, ptemail, ptnationality, ptaddress1, ptaddress2, ptcode) VALUES
     ('XP01', '1', 'Xavier Quill', 'M', (current_date + 1 - interval '48 years')::date, '7770001', 'xavier@example.com', 'Kenyan', '12 Main St', 'Kochi', 'GEN'),
     ('XP02', '1', 'Xander Late', 'M', '1950-01-01', '7770002', '', '', '', '', NULL),
