@@ -21,7 +21,7 @@ INSERT INTO patient (ptno, sacode, ptfullname, ptgender, ptdob, ptmobile, ptemai
     ('XP04', '2', 'Xiomara Gel', 'F', '1990-01-20', '7770004', '', '', '', '', NULL);
 INSERT INTO patient (ptno, sacode, ptfullname, ptgender, ptdob) SELECT 'XPG' || n, '1', 'Xpager Person ' || n, 'M', '2000-01-01' FROM generate_series(10, 21) n;
 INSERT INTO death_register VALUES ('XP02', '2026-01-01');
-INSERT INTO patient_message VALUES ('XP03', 'pays first', true), ('XP04', 'allergic to gel', false);
+INSERT INTO patient_message VALUES ('XP03', 'pays first', true), ('XP04', 'use patient''s own gel', false);
 
 INSERT INTO physio_request VALUES (4242, 'USTH', 'XP01', '2030-01-02');
 INSERT INTO booking (bk_slno, ho_code, eq_code, eqt_code, phy_code, ptno, sacode, salutation, patient_name, mobile, email, address1, address2, dob, day_age,

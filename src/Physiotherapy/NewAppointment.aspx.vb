@@ -505,7 +505,7 @@ Public Class AppointmentBookingPage
 
 					If sPatientMessage.Trim.Length > 0 Then
 						btnSaveAppointment.Visible = False
-						RunScript("$('#divPMessage').html('" & StrConv(sPatientMessage, VbStrConv.ProperCase) & "');")
+						RunScript("$('#divPMessage').text('" & HttpUtility.JavaScriptStringEncode(StrConv(sPatientMessage, VbStrConv.ProperCase)) & "');")
 						RunScript("$('#divPatientMessage').show();")
 						RunScript("$('#btnMsgOK').hide();")
 						RunScript("$('#btnMsgClose').show();")
@@ -515,7 +515,7 @@ Public Class AppointmentBookingPage
 				Else
 					If sPatientMessage.Trim.Length > 0 Then
 						btnSaveAppointment.Visible = True
-						RunScript("$('#divPMessage').html('" & StrConv(sPatientMessage, VbStrConv.ProperCase) & "').show();")
+						RunScript("$('#divPMessage').text('" & HttpUtility.JavaScriptStringEncode(StrConv(sPatientMessage, VbStrConv.ProperCase)) & "').show();")
 						RunScript("$('#divPatientMessage').show();")
 						RunScript("$('#btnMsgOK').show();")
 						RunScript("$('#btnMsgClose').hide();")
@@ -649,7 +649,7 @@ Public Class AppointmentBookingPage
 
 						If sPatientMessage.Trim.Length > 0 Then
 							btnSaveAppointment.Visible = False
-							RunScript("$('#divPMessage').html('" & StrConv(sPatientMessage, VbStrConv.ProperCase) & "');")
+							RunScript("$('#divPMessage').text('" & HttpUtility.JavaScriptStringEncode(StrConv(sPatientMessage, VbStrConv.ProperCase)) & "');")
 							RunScript("$('#divPatientMessage').show();")
 							RunScript("$('#btnMsgOK').hide();")
 							RunScript("$('#btnMsgClose').show();")
@@ -659,7 +659,7 @@ Public Class AppointmentBookingPage
 					Else
 						If sPatientMessage.Trim.Length > 0 Then
 							btnSaveAppointment.Visible = True
-							RunScript("$('#divPMessage').html('" & StrConv(sPatientMessage, VbStrConv.ProperCase) & "').show();")
+							RunScript("$('#divPMessage').text('" & HttpUtility.JavaScriptStringEncode(StrConv(sPatientMessage, VbStrConv.ProperCase)) & "').show();")
 							RunScript("$('#divPatientMessage').show();")
 							RunScript("$('#btnMsgOK').show();")
 							RunScript("$('#btnMsgClose').hide();")
@@ -735,6 +735,7 @@ Public Class AppointmentBookingPage
 			AppSearch.Style.Item("Display") = "block"
 		Catch ex As Exception
 			_dt.Dispose()
+			_genFun.AddToLogFile("Method : " & Reflection.MethodBase.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
 		End Try
 	End Sub
 	Private Function FillFreeSlots(sDate As String, sMachines As String, sStartTime As String, sMode As String, Optional nAppSerial As Long = 0) As IEnumerable
@@ -864,7 +865,7 @@ Public Class AppointmentBookingPage
 	End Sub
 
 	Public Function IsEmail(ByVal email As String) As Boolean
-		Static emailRegex As New System.Text.RegularExpressions.Regex("^[_a-z0-9-]+(.[a-z0-9-]+)@[a-z0-9-]+(.[a-z0-9-]+)*(.[a-z]{2,4})$")
+		Static emailRegex As New System.Text.RegularExpressions.Regex("^[_a-z0-9-]+(.[a-z0-9-]+)@[a-z0-9-]+(.[a-z0-9-]+)*(.[a-z]{2,4})$", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
 		Return emailRegex.IsMatch(email)
 	End Function
 	Protected Function SetRowColor(sRowType As String) As Color

@@ -66,11 +66,11 @@ Public Class PatientTests
 		Assert.DoesNotContain("Patient ID: XP02", oPage.Html)
 		oPage = OpenNew()
 		oPage.Post("__EVENTTARGET=grdclick", "hidptno=XP03")
-		Assert.Contains("$('#divPMessage').html('Pays First')", oPage.Html)
+		Assert.Contains("$('#divPMessage').text('Pays First')", oPage.Html)
 		Assert.DoesNotContain("id=""btnSaveAppointment""", oPage.Html)
 		oPage = OpenNew()
 		oPage.Post("__EVENTTARGET=grdclick", "hidptno=XP04")
-		Assert.Contains("$('#divPMessage').html('Allergic To Gel')", oPage.Html)
+		Assert.Contains("$('#divPMessage').text('Use Patient\u0027s Own Gel')", oPage.Html)
 		Assert.Contains("id=""btnSaveAppointment""", oPage.Html)
 	End Sub
 End Class
