@@ -109,14 +109,8 @@ Public Class AppointmentBookingPage
 			_sessionFun.CheckSession()
 			If IsPostBack = False Then
 				AppHistoryDiv.Visible = False
-				Dim _Doctorbll As New DoctorBLL
-				Dim _AppointmentBLL As New AppointmentBLL
-				Dim _ScheduleBLL As New ScheduleBLL
-				Dim sTemp As String
 				Dim _dt As New DataTable
-				Dim _dt1 As New DataTable
 				Dim dt3 As DataTable
-				Dim _SpecialityBll As New SpecialityBLL
 				Dim _Criteria As New Criteria
 				Try
 
@@ -173,9 +167,7 @@ Public Class AppointmentBookingPage
 							txtPatientId.Value = _PhyDTO.PatientNo
 							If _PhyDTO.PatientNo.ToString.Trim.Length > 0 Then
 								Dim dtmStartDate As Date
-								Dim dtmSearchValue As Date
 								_genFun.ConvertToDate(lblAppDate.InnerText, dtmStartDate, "dd/MM/yyyy")
-								_genFun.ConvertToDate(Request("Date"), dtmSearchValue, "dd/MM/yyyy")
 								dt3 = _PhyBLL.GetMachineAppointmentHistory(_PhyDTO.PatientNo, dtmStartDate, 500, False)
 
 								AppHistoryGrid.DataSource = dt3
@@ -250,8 +242,7 @@ Public Class AppointmentBookingPage
 						End If
 
 						DdlGender.SelectedValue = _PhyDTO.Gender
-						Dim cConfirm As Char = _PhyDTO.PTC_CONFIRM
-						If cConfirm.ToString.Trim = "Y" Then
+						If _PhyDTO.PTC_CONFIRM.ToString.Trim = "Y" Then
 							chkConfirm.Checked = True
 						Else
 							chkConfirm.Checked = False
@@ -330,7 +321,6 @@ Public Class AppointmentBookingPage
 				Finally
 
 					_dt.Dispose()
-					_dt1.Dispose()
 				End Try
 
 			End If
@@ -398,7 +388,6 @@ Public Class AppointmentBookingPage
 		Dim _dt As DataTable
 		Dim _AppHistorydt As New DataTable
 		Dim _PatientDT As New DataTable
-		Dim _FileBll As New PhyFileBLL
 		Dim _PatientDto As New PatientDto
 		Dim _GenFun As New GenFunction
 		Dim _PhysioBll As New PhysioBLL
@@ -534,7 +523,6 @@ Public Class AppointmentBookingPage
 		Dim _dt As DataTable
 		Dim _AppHistorydt As DataTable
 		Dim _PatientDT As DataTable
-		Dim _FileBll As PhyFileBLL
 		Dim _PatientDto As PatientDto
 		Dim _GenFun As GenFunction
 		Dim _PhysioBll As PhysioBLL
@@ -543,7 +531,6 @@ Public Class AppointmentBookingPage
 			_Criteria = New Criteria
 			_AppHistorydt = New DataTable
 			_PatientDT = New DataTable
-			_FileBll = New PhyFileBLL
 			_PatientDto = New PatientDto
 			_GenFun = New GenFunction
 			_PhysioBll = New PhysioBLL
@@ -740,12 +727,9 @@ Public Class AppointmentBookingPage
 	End Sub
 	Private Function FillFreeSlots(sDate As String, sMachines As String, sStartTime As String, sMode As String, Optional nAppSerial As Long = 0) As IEnumerable
 		Dim _GenFun As New GenFunction
-		Dim _ScheduleBLL As New ScheduleBLL
 		Dim _PhysioBLL As New PhysioBLL
-		Dim _apptBll As New AppointmentBLL
 		Dim dataTableSchedules As New DataTable
 		Dim dataTableAppointments As New DataTable
-		Dim _AppBlockBll As New AppBlockBLL
 		Dim dataTableAppBlock As New DataTable
 		Dim hashPrivilegeAppCheck As New List(Of String)
 		Dim sCheckingTime As Date
@@ -767,7 +751,6 @@ Public Class AppointmentBookingPage
 			dataTableAppBlock = _PhysioBLL.GetAppSlotBlockingForMachine(sMachines, dateToCheck, dateToCheck)
 			Dim Flag As Boolean
 			Dim isFirstDone As Boolean
-			Dim sLastSlot As Date
 			Dim nDuration As Integer
 			For Each dr As DataRow In dataTableSchedules.Rows
 				sCheckingTime = dr("FromTime")
@@ -965,9 +948,7 @@ Public Class AppointmentBookingPage
 				_PhyDTO.RefHospCode = cmbRefHospital.SelectedValue
 			End If
 			_PhyDTO.PatientName = txtFirstName.Value
-			Dim Address As String
-			Address = txtAddress.Value
-			Dim sAdd() As String = Address.Split(",")
+			Dim sAdd() As String = txtAddress.Value.Split(",")
 			If Not PatientDTo Is Nothing Then
 				_PhyDTO.Address1 = PatientDTo.PtAddress1
 				_PhyDTO.Address2 = PatientDTo.PtAddress2
@@ -1042,7 +1023,7 @@ Public Class AppointmentBookingPage
 							_PhyDTO.Cancelled = True
 							_PhyDTO.BK_SlNo = Request("AppSerial").Trim
 							_PhyDTO.Remarks = "Cancelled From Cut operation"
-							Dim IsCancel As Boolean = _PhyBLL.CancelAppoinment(_PhyDTO)
+							_PhyBLL.CancelAppoinment(_PhyDTO)
 						End If
 					End If
 					_genFun.RunScript(Me, "ShowError('Warning','Data Saved Successfully')", False)
