@@ -182,7 +182,7 @@ Public Class AppointmentBookingPage
 								Dim sPatienttype As String = ""
 								Dim dt4 As New DataTable
 								Dim _PatientDT As New DataTable
-								_PatientDT = _PatientBll.GetPatientById(_PhyDTO.PatientNo.ToString.ToString.Trim, "", "", "", "")
+								_PatientDT = _PatientBll.GetPatientById(_PhyDTO.PatientNo.ToString.Trim, "", "", "", "")
 								If Not IsNothing(_PatientDT) Then
 									sPatienttype = _PatientDT.Rows(0).Item("PTCODE").ToString
 								End If
@@ -226,7 +226,7 @@ Public Class AppointmentBookingPage
 						txtAddress.Value = _PhyDTO.Address1
 						txtRemarks.Value = _PhyDTO.Remarks
 						txtDOB.Value = _PhyDTO.DOB.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
-						Dim PDate As Date = If((IsDBNull(_PhyDTO.DOB)), Date.Today, _PhyDTO.DOB)
+						Dim PDate As Date = If(IsDBNull(_PhyDTO.DOB), Date.Today, _PhyDTO.DOB)
 						If DateDiff(DateInterval.Day, PDate, Date.Today) <> 0 Then
 							Dim iYear As Long = DateDiff(DateInterval.Year, PDate, Date.Today)
 							Dim iMonths As Long = DateDiff(DateInterval.Month, PDate.AddYears(iYear), Date.Today)
@@ -452,7 +452,7 @@ Public Class AppointmentBookingPage
 
 			txtAddress.Value = sAddress
 			txtDOB.Value = _PatientDto.PtDOB.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
-			Dim PDate As Date = If((IsDBNull(_PatientDto.PtDOB)), Date.Today, _PatientDto.PtDOB)
+			Dim PDate As Date = If(IsDBNull(_PatientDto.PtDOB), Date.Today, _PatientDto.PtDOB)
 			If DateDiff(DateInterval.Day, PDate, Date.Today) <> 0 Then
 				Dim iYear As Long = DateDiff(DateInterval.Year, PDate, Date.Today)
 				Dim iMonths As Long = DateDiff(DateInterval.Month, PDate.AddYears(iYear), Date.Today)
@@ -595,7 +595,7 @@ Public Class AppointmentBookingPage
 
 				txtAddress.Value = sAddress
 				txtDOB.Value = _PatientDto.PtDOB.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
-				Dim PDate As Date = If((IsDBNull(_PatientDto.PtDOB)), Date.Today, _PatientDto.PtDOB)
+				Dim PDate As Date = If(IsDBNull(_PatientDto.PtDOB), Date.Today, _PatientDto.PtDOB)
 				If DateDiff(DateInterval.Day, PDate, Date.Today) <> 0 Then
 					Dim iYear As Long = DateDiff(DateInterval.Year, PDate, Date.Today)
 					Dim iMonths As Long = DateDiff(DateInterval.Month, PDate.AddYears(iYear), Date.Today)
