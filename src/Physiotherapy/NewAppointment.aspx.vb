@@ -110,7 +110,7 @@ Public Class AppointmentBookingPage
 			If IsPostBack = False Then
 				AppHistoryDiv.Visible = False
 				Dim _dt As New DataTable
-				Dim dt3 As DataTable
+				Dim _AppHistorydt As DataTable
 				Dim _Criteria As New Criteria
 				Try
 
@@ -168,19 +168,19 @@ Public Class AppointmentBookingPage
 							If _PhyDTO.PatientNo.ToString.Trim.Length > 0 Then
 								Dim dtmStartDate As Date
 								_genFun.ConvertToDate(lblAppDate.InnerText, dtmStartDate, "dd/MM/yyyy")
-								dt3 = _PhyBLL.GetMachineAppointmentHistory(_PhyDTO.PatientNo, dtmStartDate, 500, False)
+								_AppHistorydt = _PhyBLL.GetMachineAppointmentHistory(_PhyDTO.PatientNo, dtmStartDate, 500, False)
 
-								AppHistoryGrid.DataSource = dt3
+								AppHistoryGrid.DataSource = _AppHistorydt
 								AppHistoryGrid.DataBind()
 								BindGridColor()
-								If dt3.Rows.Count > 0 Then
+								If _AppHistorydt.Rows.Count > 0 Then
 									AppHistoryDiv.Visible = True
 								Else
 									AppHistoryDiv.Visible = False
 								End If
 								Dim _PatientBll As New PatientBLL
 								Dim sPatienttype As String = ""
-								Dim dt4 As New DataTable
+								Dim _PatientTypeDT As New DataTable
 								Dim _PatientDT As New DataTable
 								_PatientDT = _PatientBll.GetPatientById(_PhyDTO.PatientNo.ToString.Trim, "", "", "", "")
 								If Not IsNothing(_PatientDT) Then
@@ -188,9 +188,9 @@ Public Class AppointmentBookingPage
 								End If
 
 								If sPatienttype.Trim.Length > 0 Then
-									dt4 = _PatientBll.GetPatientType("", sPatienttype)
-									If Not IsNothing(dt4) Then
-										lblPatientType.InnerText = dt4.Rows(0).Item("PTC_DESC").ToString
+									_PatientTypeDT = _PatientBll.GetPatientType("", sPatienttype)
+									If Not IsNothing(_PatientTypeDT) Then
+										lblPatientType.InnerText = _PatientTypeDT.Rows(0).Item("PTC_DESC").ToString
 									End If
 								Else
 									lblPatientType.InnerText = ""
@@ -1011,8 +1011,8 @@ Public Class AppointmentBookingPage
 					_PhyDTO.BK_SlNo = Request("AppSerial").Trim
 				End If
 			End If
-			Dim IsCheckMachMail As Boolean = _PhyBLL.CheckMultiDevice(_PhyDTO)
-			If IsCheckMachMail = True AndAlso (HdnisMultiDevice.Value = "false" Or HdnisMultiDevice.Value = False) Then
+			Dim IsMultiDevice As Boolean = _PhyBLL.CheckMultiDevice(_PhyDTO)
+			If IsMultiDevice = True AndAlso (HdnisMultiDevice.Value = "false" Or HdnisMultiDevice.Value = False) Then
 				_genFun.RunScript(Me, "ShowError('Warning','Patient Is Already Taken Appointment On Another Machine In The Same Time')", True)
 				Exit Sub
 			Else
